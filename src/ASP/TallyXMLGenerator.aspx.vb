@@ -7,6 +7,7 @@ Namespace ASP
     <System.Runtime.CompilerServices.CompilerGlobalScope()>
     Public Class fainterface_tallyxmlgenerator_aspx
         Inherits Global.FAInterface_TallyXMLGenerator
+        Implements System.Web.SessionState.IRequiresSessionState
 
         ''' <summary>
         ''' These shared fields are set once and shared by every instance of this page.
