@@ -1660,6 +1660,10 @@ Partial Class FAInterface_TallyXMLGenerator
         ' The octet-stream type makes the browser save the XML instead of displaying it.
         Response.ContentType = "application/octet-stream"
         Response.Write(xmlData)
+        ' Mono at times lets the page run on and render after Response.End, so the file is sent
+        ' now and nothing written after it is.
+        Response.Flush()
+        Response.SuppressContent = True
         ' Response.End stops the request by raising ThreadAbortException, so nothing after the
         ' download call runs and the page itself is not rendered.
         Response.[End]()
