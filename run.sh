@@ -19,7 +19,10 @@ install() {
 }
 
 database() {
-    service postgresql start
+    if ! service postgresql status >/dev/null 2>&1; then
+        service postgresql start
+        STARTED_POSTGRES=1
+    fi
     local sql="psql -v ON_ERROR_STOP=1 -tAc"
     su postgres -c "$sql \"SELECT 1 FROM pg_roles WHERE rolname = 'tally'\"" | grep -q 1 ||
         su postgres -c "$sql \"CREATE ROLE tally LOGIN PASSWORD 'tally'\""
@@ -76,6 +79,7 @@ stop() {
     local run=$1
     [ -f "$run/nginx.pid" ] && kill "$(cat "$run/nginx.pid")" 2>/dev/null || true
     [ -f "$run/fastcgi.pid" ] && kill "$(cat "$run/fastcgi.pid")" 2>/dev/null || true
+    rm -f "$run/nginx.pid" "$run/fastcgi.pid"
 }
 
 case "${1:-}" in
@@ -101,7 +105,7 @@ test)
     mkdir -p "$RUN/site"
     cp -r src/bin src/Web.config "$RUN/site/"
     sed -i 's/Database=tally;/Database=tally_test;/' "$RUN/site/Web.config"
-    trap 'stop "$RUN"' EXIT
+    trap 'stop "$RUN"; [ -z "${STARTED_POSTGRES:-}" ] || service postgresql stop' EXIT
     serve "$RUN/site" 8081 "$RUN"
     mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/bin/Tests.dll
     ;;
