@@ -911,9 +911,13 @@ Partial Class FAInterface_TallyXMLGenerator
 
                 Dim alCreditUnique As New ArrayList
 
-                ' Every debit row without a machine starts its own voucher, ordered by TYP. A
-                ' receipt with two such rows therefore yields two vouchers.
+                ' A debit row without a machine starts a voucher, ordered by TYP, unless an
+                ' earlier row already took the same rows: those of its receipt on its ledger, or
+                ' all rows of a refund. A receipt with debits on two ledgers yields two vouchers.
                 For Each drVoucherMaster In dtInput.Select("[SWIPEMACHINENAME] IS NULL AND [UNIQUEID] IN ('" & AdvUnique & "') AND DEBIT >0", "TYP ASC")
+                    Dim strVoucherKey As String = drVoucherMaster("UNIQUEID") & "|" & If(drVoucherMaster("TYP") = "REF", "", drVoucherMaster("ACCOUNTNAME"))
+                    If alCreditUnique.Contains(strVoucherKey) Then Continue For
+                    alCreditUnique.Add(strVoucherKey)
 
                     objVoucher = New Cylaza.Mediware.TallySDK.Voucher
                     dblDebitAmount = 0
@@ -948,8 +952,8 @@ Partial Class FAInterface_TallyXMLGenerator
 
                     End With
 
-                    ' The total is reset for every voucher so that amounts never carry over
-                    ' between receipts.
+                    ' Each credit line takes its own row's amount, set in the loops below, so
+                    ' amounts never carry over between lines or receipts.
                     dblTotalCreditAmount = 0
                     If drVoucherMaster("TYP") <> "REF" Then
 
@@ -959,11 +963,9 @@ Partial Class FAInterface_TallyXMLGenerator
                             dblDebitAmount = Val(drVoucherData("DEBIT"))
                             dblCreditAmount = Val(drVoucherData("CREDIT"))
 
-                            ' The running total is updated before the credit check, so each credit
-                            ' line carries the sum so far rather than this row's amount. When only
-                            ' one row matches, the debit and the credit are equal. Example: a
-                            ' debit of 5000 gives a credit of 5000.
-                            dblTotalCreditAmount += dblDebitAmount
+                            ' Each debit is matched by a credit of the same amount to the advance
+                            ' ledger. Example: debits of 100 and 200 give credits of 100 and 200.
+                            dblTotalCreditAmount = dblDebitAmount
 
                             '--------------Debit--------------
                             If dblDebitAmount > 0 Then
@@ -1031,7 +1033,9 @@ Partial Class FAInterface_TallyXMLGenerator
                             dblDebitAmount = Val(drVoucherData("DEBIT"))
                             dblCreditAmount = Val(drVoucherData("CREDIT"))
 
-                            dblTotalCreditAmount += dblDebitAmount
+                            ' A refund's credit line takes the row's own credit, whatever the order
+                            ' of its rows.
+                            dblTotalCreditAmount = dblCreditAmount
 
                             '--------------Debit--------------
                             If dblDebitAmount > 0 Then

@@ -48,7 +48,7 @@ Public Class SiteTests
     <InlineData("OPCollection", 2, "R4 A1")>
     <InlineData("IPCash", 2, "R5 IP12 Ravi 10/03/2026")>
     <InlineData("IPCredit", 2, "R6 Mala Star")>
-    <InlineData("AdvReceipt", 8, "R7 Anu POS1 AXIS")>
+    <InlineData("AdvReceipt", 13, "R7 Anu POS1 AXIS")>
     <InlineData("Pharmacy", 0, Nothing)>
     Public Sub List_ShowsTheRowsOfTheTypeWithTheirNarrationFilled(ByVal type As String, ByVal count As Integer, ByVal narration As String)
         Dim browser As New Browser()
@@ -69,7 +69,7 @@ Public Class SiteTests
     <InlineData("OPCollection", "Receipt: HDFC Bank -700 [bank Cheque/DD HDFC NEFT9 -700]; Star Health 700 [bill OCL1 700] (R4 A2)")>
     <InlineData("IPCash", "Receipt: Cash -5000; IP Revenue 5000 [bill IP12 5000]")>
     <InlineData("IPCredit", "Journal: Star Health -9000 [bank Cheque/DD ICICI CHQ7 20260308 -9000]; IP Revenue 9000 [bill IP13 9000]")>
-    <InlineData("AdvReceipt", "Receipt: Card Settlement -800 [bank Others AXIS T1 -800]; Patient Advance 500 [bill P1 500]; Patient Advance 300 [bill P2 300] | Receipt: Cash -1000; Patient Advance 1000 [bill P3 1000] | Payment: Patient Advance -200; Cash 200 [bill P4 200]")>
+    <InlineData("AdvReceipt", "Receipt: Card Settlement -800 [bank Others AXIS T1 -800]; Patient Advance 500 [bill P1 500]; Patient Advance 300 [bill P2 300] | Receipt: Cash -1000; Patient Advance 1000 [bill P3 1000] | Receipt: Cash -100; Patient Advance 100 [bill P5 100]; Cash -200; Patient Advance 200 [bill P5 200] | Payment: Patient Advance -200; Cash 200 [bill P4 200] | Payment: Cash 150 [bill P6 150]; Patient Advance -150")>
     Public Sub Generate_DownloadsTheListedRowsAsTallyVouchers(ByVal type As String, ByVal vouchers As String)
         Dim browser As New Browser()
         browser.SignIn("HTYPES")

@@ -41,7 +41,12 @@ INSERT INTO TALLYLEDGERROW (HO_CODE, VOUCHERTYPE, UNIQUEID, BILDATE, REFNO, TYP,
     ('HTYPES', 'AdvReceipt', 'ADV3', '2026-03-10', 'R9', 'ADV', 'Cash', 1000, 0, NULL, NULL, NULL, 'P3', 'Chitra', NULL, NULL, NULL, NULL, NULL),
     ('HTYPES', 'AdvReceipt', 'ADV3', '2026-03-10', 'R9', 'ADV', 'Patient Advance', 0, 1000, NULL, NULL, NULL, 'P3', 'Chitra', NULL, NULL, NULL, NULL, NULL),
     ('HTYPES', 'AdvReceipt', 'ADV4', '2026-03-10', 'R10', 'REF', 'Patient Advance', 200, 0, NULL, NULL, NULL, 'P4', 'Devi', NULL, NULL, NULL, NULL, NULL),
-    ('HTYPES', 'AdvReceipt', 'ADV4', '2026-03-10', 'R10', 'REF', 'Cash', 0, 200, NULL, NULL, NULL, 'P4', 'Devi', NULL, NULL, NULL, NULL, NULL);
+    ('HTYPES', 'AdvReceipt', 'ADV4', '2026-03-10', 'R10', 'REF', 'Cash', 0, 200, NULL, NULL, NULL, 'P4', 'Devi', NULL, NULL, NULL, NULL, NULL),
+    ('HTYPES', 'AdvReceipt', 'ADV5', '2026-03-10', 'R11', 'ADV', 'Cash', 100, 0, NULL, NULL, NULL, 'P5', 'Esha', NULL, NULL, NULL, NULL, NULL),
+    ('HTYPES', 'AdvReceipt', 'ADV5', '2026-03-10', 'R11', 'ADV', 'Cash', 200, 0, NULL, NULL, NULL, 'P5', 'Esha', NULL, NULL, NULL, NULL, NULL),
+    ('HTYPES', 'AdvReceipt', 'ADV5', '2026-03-10', 'R11', 'ADV', 'Patient Advance', 0, 300, NULL, NULL, NULL, 'P5', 'Esha', NULL, NULL, NULL, NULL, NULL),
+    ('HTYPES', 'AdvReceipt', 'ADV6', '2026-03-10', 'R12', 'REF', 'Cash', 0, 150, NULL, NULL, NULL, 'P6', 'Gita', NULL, NULL, NULL, NULL, NULL),
+    ('HTYPES', 'AdvReceipt', 'ADV6', '2026-03-10', 'R12', 'REF', 'Patient Advance', 150, 0, NULL, NULL, NULL, 'P6', 'Gita', NULL, NULL, NULL, NULL, NULL);
 
 -- The listing's filters: type, hospital and both ends of the range D to D + 1.
 INSERT INTO TALLYLEDGERROW (HO_CODE, VOUCHERTYPE, UNIQUEID, BILDATE, ACCOUNTNAME) VALUES
