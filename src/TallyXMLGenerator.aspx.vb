@@ -396,7 +396,9 @@ Partial Class FAInterface_TallyXMLGenerator
 
         Catch ex As Exception
             Dim _genFn As New GenFunction
-            ' Errors are only logged, and the user sees an empty list without a message.
+            ' Errors are only logged, and the user sees an empty list without a message. The kept
+            ' table is dropped, so generation never exports the previous type's rows.
+            Me.ViewState("_LedgerDetails") = Nothing
             _genFn.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
@@ -500,7 +502,8 @@ Partial Class FAInterface_TallyXMLGenerator
             If Me.ddlXMLFileType.SelectedValue = "OPCash" Then
 
                 ' This is the table stored by FillRepeater for the same type. If no listing has
-                ' run in this page's life, ViewState holds nothing for this key.
+                ' run in this page's life, or the last one failed, ViewState holds nothing for
+                ' this key.
                 Dim dtInput As DataTable = ViewState("_LedgerDetails")
                 Dim dvInput As DataView
                 Dim dtInputUnique As DataTable

@@ -92,6 +92,18 @@ Public Class SiteTests
         Assert.Contains("ShowError('Warning','There are no vouchers to export for the listed rows.');", browser.Html)
     End Sub
 
+    <Fact>
+    Public Sub Generate_AfterTheNewTypeFailedToList_SendsNoFileOfTheOldTypesRows()
+        Dim browser As New Browser()
+        browser.SignIn("HFAIL")
+        browser.PostBack("btnSearch", "OPCash", D, D, inPanel:=True)
+        Assert.Equal(1, browser.Rows("hidSlno").Count)
+        browser.PostBack("ddlXMLFileType", "OPCredit", D, D, inPanel:=True)
+        Assert.Empty(browser.Rows("hidSlno"))
+        Dim response = browser.PostBack("btnXMLGenerate", "OPCredit", D, D)
+        Assert.Equal("text/html", response.Content.Headers.ContentType.MediaType)
+    End Sub
+
     Private Shared Function Entry(ByVal e As XElement) As String
         Dim text As String = e.Element("LEDGERNAME").Value & " " & Amount(e)
         For Each bank As XElement In e.Elements("BANKALLOCATIONS.LIST")

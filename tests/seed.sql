@@ -12,7 +12,7 @@ INSERT INTO TALLYNARRATION (TNC_TYPE, TNC_NARRATION) VALUES
     ('AdvReceipt', '<REFNO> <PATIENTNAME> <SWIPEMACHINE> <BANKNAME>');
 
 INSERT INTO TALLYCOMPANY (HO_CODE, TCC_COMPANYNAME) VALUES
-    ('HOPEN', 'Old Books'), ('HOPEN', 'New Books'), ('HTYPES', 'Type Books'), ('HEMPTY', 'Empty Books');
+    ('HOPEN', 'Old Books'), ('HOPEN', 'New Books'), ('HTYPES', 'Type Books'), ('HEMPTY', 'Empty Books'), ('HFAIL', 'Fail Books');
 
 -- Opening the page: yesterday's row is listed, the one three days back is not.
 INSERT INTO TALLYLEDGERROW (HO_CODE, VOUCHERTYPE, UNIQUEID, BILDATE, REFNO, TYP, ACCOUNTNAME, DEBIT, CREDIT, FRMBIL, TOBIL) VALUES
@@ -47,6 +47,11 @@ INSERT INTO TALLYLEDGERROW (HO_CODE, VOUCHERTYPE, UNIQUEID, BILDATE, REFNO, TYP,
     ('HTYPES', 'AdvReceipt', 'ADV5', '2026-03-10', 'R11', 'ADV', 'Patient Advance', 0, 300, NULL, NULL, NULL, 'P5', 'Esha', NULL, NULL, NULL, NULL, NULL),
     ('HTYPES', 'AdvReceipt', 'ADV6', '2026-03-10', 'R12', 'REF', 'Cash', 0, 150, NULL, NULL, NULL, 'P6', 'Gita', NULL, NULL, NULL, NULL, NULL),
     ('HTYPES', 'AdvReceipt', 'ADV6', '2026-03-10', 'R12', 'REF', 'Patient Advance', 150, 0, NULL, NULL, NULL, 'P6', 'Gita', NULL, NULL, NULL, NULL, NULL);
+
+-- A listing that fails: the OP Credit row has no REFNO.
+INSERT INTO TALLYLEDGERROW (HO_CODE, VOUCHERTYPE, UNIQUEID, BILDATE, REFNO, TYP, ACCOUNTNAME, DEBIT, CREDIT, PATIENTID, PATIENTNAME) VALUES
+    ('HFAIL', 'OPCash', 'FOP1', '2026-03-10', 'RF1', 'BIL', 'Cash', 100, 0, 'F1', 'Hari'),
+    ('HFAIL', 'OPCredit', 'FCR1', '2026-03-10', NULL, 'BIL', 'Star Health', 100, 0, 'F1', 'Hari');
 
 -- The listing's filters: type, hospital and both ends of the range D to D + 1.
 INSERT INTO TALLYLEDGERROW (HO_CODE, VOUCHERTYPE, UNIQUEID, BILDATE, ACCOUNTNAME) VALUES
