@@ -1653,6 +1653,8 @@ Partial Class FAInterface_TallyXMLGenerator
 
             End If
 
+        Catch ex As System.Threading.ThreadAbortException
+            ' This is Response.End ending the request after a download, not an error.
         Catch ex As Exception
             _genFn.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
