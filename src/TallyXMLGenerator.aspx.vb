@@ -843,8 +843,8 @@ Partial Class FAInterface_TallyXMLGenerator
                     Next
 
                     ' This turns the collected ids into the body of an IN list. Example:
-                    ' "A1,A2,A3," becomes "A1,A2,A3", then "A1','A2','A3", and the quotes added at
-                    ' 908 make it ('A1','A2','A3'). If no debit rows were collected, the list is
+                    ' "A1,A2,A3," becomes "A1,A2,A3", then "A1','A2','A3", and the quotes of the
+                    ' filter below make it ('A1','A2','A3'). If no debit rows were collected, the list is
                     ' (''), which matches only an empty UNIQUEID.
                     strUniqueID1 = strUniqueID1.TrimEnd(",")
                     strUniqueID1 = strUniqueID1.Replace(",", "','")
@@ -908,8 +908,8 @@ Partial Class FAInterface_TallyXMLGenerator
                 Next
 
                 AdvUnique = AdvUnique.TrimEnd(",")
-                ' The IN list is built the same way as at 905, from the receipts that have a debit
-                ' and no machine.
+                ' The IN list is built the same way as for the swipe-machine credits, from the
+                ' receipts that have a debit and no machine.
                 AdvUnique = AdvUnique.Replace(",", "','")
 
                 Dim alCreditUnique As New ArrayList
@@ -1190,7 +1190,7 @@ Partial Class FAInterface_TallyXMLGenerator
                                     With BillReference
                                         .ReferenceType = Cylaza.Mediware.TallySDK.BillReferenceType.New_Reference
                                         ' A null PATIENTID falls back to the full UNIQUEID.
-                                        ' Otherwise the id is trimmed as at 924.
+                                        ' Otherwise the id is trimmed as in AdvReceipt.
                                         .BillReference = If(IsDBNull(drVoucherData("PATIENTID")), drVoucherData("UNIQUEID"), Right(drVoucherData("PATIENTID"), replacementLeadingCount))
                                         .Amount = dblCreditAmount
                                     End With
@@ -1572,7 +1572,7 @@ Partial Class FAInterface_TallyXMLGenerator
                                 .AmountType = Cylaza.Mediware.TallySDK.AmountType.Debit
                                 .Amount = dblDebitAmount
                                 .LedgerName = drVoucherData("ACCOUNTNAME")
-                                ' This follows the same rule as at 1468.
+                                ' This follows the same rule as in OPCollection.
                                 If Not objDRNarration.Equals(strNarration) Then
                                     .Narration = objDRNarration
                                 End If
