@@ -166,7 +166,6 @@ Partial Class FAInterface_TallyXMLGenerator
 
                 dtVoucerDetail.Clear()
                 dtVoucerDetail = _FAInterfaceBLL.GetCautionDepositConsolidated(FrmDate, ToDate, ReportType, Session("HoCode"))
-                Dim dt2 As New DataTable
 
                 dtVoucerDetail.Columns.Add("NARRATION")
                 dtVoucerDetail.Columns("NARRATION").ReadOnly = False
