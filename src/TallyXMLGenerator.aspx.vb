@@ -843,8 +843,8 @@ Partial Class FAInterface_TallyXMLGenerator
 
                     ' This turns the collected ids into the body of an IN list. Example:
                     ' "A1,A2,A3," becomes "A1,A2,A3", then "A1','A2','A3", and the quotes of the
-                    ' filter below make it ('A1','A2','A3'). If no debit rows were collected, the list is
-                    ' (''), which matches only an empty UNIQUEID.
+                    ' filter below make it ('A1','A2','A3'). If no debit rows were collected, the list
+                    ' is (''), which matches only an empty UNIQUEID.
                     strUniqueID1 = strUniqueID1.TrimEnd(",")
                     strUniqueID1 = strUniqueID1.Replace(",", "','")
 
