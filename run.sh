@@ -107,7 +107,9 @@ test)
     sed -i 's/Database=tally;/Database=tally_test;/' "$RUN/site/Web.config"
     trap 'stop "$RUN"; [ -z "${STARTED_POSTGRES:-}" ] || service postgresql stop' EXIT
     serve "$RUN/site" 8081 "$RUN"
-    mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/bin/Tests.dll
+    # -noshadow: the assemblies load from tests/bin. A CI run once failed every test with
+    # "Method has zero rva" on xunit.assert, loaded from the shadow copy Mono had made in /tmp.
+    mono "$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/bin/Tests.dll -noshadow
     ;;
 *)
     echo "usage: $0 start|test" >&2
